@@ -13,7 +13,7 @@ Partial Public Class MainWindow
     Private _contentLoaded As Boolean
 
     <System.Diagnostics.DebuggerNonUserCodeAttribute(), System.CodeDom.Compiler.GeneratedCodeAttribute("PresentationBuildTasks", "4.0.0.0")>
-    Public Sub InitializeComponent()
+    Public Sub InitializeComponent() Implements System.Windows.Markup.IComponentConnector.InitializeComponent
         If _contentLoaded Then
             Return
         End If

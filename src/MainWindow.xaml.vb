@@ -437,4 +437,101 @@ Partial Public Class MainWindow
     End Sub
 
 #End Region
+
+#Region "Menu, sliders and favourite boxes"
+    Private Sub showontop_click(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs)
+        Topcommad(sender, Nothing)
+    End Sub
+
+    Private Sub refresh_click(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs)
+        refreshlist()
+    End Sub
+
+    ''' <summary>
+    ''' Hides the window into the system tray; a double-click on the tray icon brings it back.
+    ''' </summary>
+    Private Sub tray_Click(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs)
+        m_NotifyIcon.Visible = True
+        Me.Hide()
+    End Sub
+
+    Private Sub seekBar_DragStarted(ByVal sender As System.Object, ByVal e As DragStartedEventArgs)
+        isDragging = True
+    End Sub
+
+    Private Sub seekBar_DragCompleted(ByVal sender As System.Object, ByVal e As DragCompletedEventArgs)
+        isDragging = False
+        Ml.Position = TimeSpan.FromSeconds(seekbar.Value)
+    End Sub
+
+    Private Sub sl_DragStarted(ByVal sender As System.Object, ByVal e As DragStartedEventArgs)
+        lbvolumn.Visibility = Windows.Visibility.Visible
+    End Sub
+
+    Private Sub sl_DragCompleted(ByVal sender As System.Object, ByVal e As DragCompletedEventArgs)
+        lbvolumn.Visibility = Windows.Visibility.Hidden
+    End Sub
+
+    ' A user's click raises Checked or Unchecked and then Click; a change made by code raises only
+    ' the first. So the first notes the change, and Click, which only a user raises, acts on it.
+    Private Sub chkCategories_CheckedStateChanged(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs)
+        check = True
+    End Sub
+
+    Private Sub chkCategories_CheckedStateChanged1(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs)
+        uncheck = True
+    End Sub
+
+    Private Sub chk_click(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs)
+        If check Or uncheck Then
+            check = False
+            togglefavorite(CType(sender, System.Windows.Controls.CheckBox).DataContext.PlaylistID)
+        End If
+    End Sub
+
+    Private Sub favorite_check(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs)
+        check = True
+    End Sub
+
+    Private Sub favorite_uncheck(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs)
+        uncheckfavo = True
+    End Sub
+
+    Private Sub favoritechk_click(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs)
+        If check Or uncheckfavo Then
+            check = False
+            uncheckfavo = False
+            togglefavorite(CType(sender, System.Windows.Controls.CheckBox).DataContext.PlaylistID)
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' Adds the channel of that playlist to the user's favourites or takes it out, then reloads both
+    ''' lists (refreshlist clears uncheck).
+    ''' </summary>
+    Sub togglefavorite(ByVal pid As Integer)
+        If a.addFavorite(usrname, pid) = -1 Then Exit Sub
+        refreshlist()
+    End Sub
+
+    Private Sub cmdhelp_Click(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs)
+        MsgBox("Ctrl+P" & vbTab & "Pause / Play (replay)" & vbNewLine &
+               "Ctrl+N" & vbTab & "Next channel" & vbNewLine &
+               "Ctrl+B" & vbTab & "Previous channel" & vbNewLine &
+               "Ctrl+F" & vbTab & "Full screen" & vbNewLine &
+               "Esc" & vbTab & "Exit full screen" & vbNewLine &
+               "Ctrl+Up" & vbTab & "Volume up" & vbNewLine &
+               "Ctrl+Down" & vbTab & "Volume down" & vbNewLine &
+               "Ctrl+M" & vbTab & "Mute / Unmute" & vbNewLine &
+               "Ctrl+D" & vbTab & "Add to / remove from favourites" & vbNewLine &
+               "Ctrl+T" & vbTab & "Always on top" & vbNewLine &
+               "F5" & vbTab & "Refresh the lists" & vbNewLine &
+               "F1" & vbTab & "This help" & vbNewLine &
+               "Ctrl+Q" & vbTab & "Close", MsgBoxStyle.Information, "TeltaTec")
+    End Sub
+
+    Private Sub cmdclose_Click(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs)
+        Me.Close()
+    End Sub
+#End Region
 End Class
