@@ -616,7 +616,7 @@ Partial Public Class LoginForm
 
       
     End Sub
-    Private Sub cmdYes1_Click(sender As Object, e As RoutedEventArgs)
+    Private Sub cmdYes1_Click(sender As Object, e As RoutedEventArgs) Handles cmdYes1.Click
         If InternetConnectionCheck.IsInternetConnected() = False Then
             MsgBox("Your Connection is down!" & vbNewLine & "Please, check your connection and try again!", 16, "TeltaTec")
             Exit Sub

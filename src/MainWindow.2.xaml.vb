@@ -70,11 +70,12 @@ Partial Public Class MainWindow
 
 
 
-    Private Sub MyNotifyIcon_MouseDoubleClick()
+    Private Sub MyNotifyIcon_MouseDoubleClick() Handles m_NotifyIcon.MouseDoubleClick
+        m_NotifyIcon.Visible = False
         Me.Show()
         Me.WindowState = WindowState.Normal
     End Sub
-    Private Sub Window_Closing(ByVal sender As System.Object, ByVal e As System.ComponentModel.CancelEventArgs)
+    Private Sub Window_Closing(ByVal sender As System.Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles Me.Closing
 
 
         If Not m_NotifyIcon.Icon Is Nothing Then
@@ -89,7 +90,7 @@ Partial Public Class MainWindow
     ''' This runs once per setting of checkativate. It resumes playback, unmutes, resets the sound
     ''' icon and then clears the flag so later activations do nothing.
     ''' </summary>
-    Private Sub MainWindow_Activated(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub MainWindow_Activated(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Activated
         If checkativate Then
             Ml.Play()
             timer.Start()
@@ -110,7 +111,7 @@ Partial Public Class MainWindow
     ''' Both branches open with FileMode.Create, which truncates an existing file. The file
     ''' therefore always holds exactly these three lines, in the order loadsetting reads them.
     ''' </summary>
-    Private Sub MainWindow_Closing(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub MainWindow_Closing(ByVal sender As Object, ByVal e As EventArgs) Handles Me.Closing
         If Dir(path & "\setting.Dat", FileAttribute.Normal) = "" Then
 
 
@@ -131,7 +132,7 @@ Partial Public Class MainWindow
 
 
 
-    Private Sub MainWindow_Loaded(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs)
+    Private Sub MainWindow_Loaded(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs) Handles Me.Loaded
         datapicker()
         Dim bc As New BandwidthCollection
         Dim replaycc As New ChannelCollection
@@ -155,12 +156,14 @@ Partial Public Class MainWindow
         addcbocategory()
 
         livetvshow()
+        myscreensize = Screen.PrimaryScreen.Bounds.Width & "x" & Screen.PrimaryScreen.Bounds.Height
         forformload()
         Try
             Try
                 ' While f8 is False, DG_SelectionChanged skips the player and bandwidth setup, so
                 ' filling the list does not start playback.
                 f8 = False
+                cc = a.GetChannelList(usrname)
                 For Each c As Channel In cc
                     DG.Items.Add(c)
                 Next
@@ -193,6 +196,7 @@ Partial Public Class MainWindow
             playicon.Source = myicon
             Me.WindowState = WindowState.Normal
             If Me.IsLoaded Then
+                clips = a.GetClips(usrname)
                 addclip()
             End If
         Catch ex As Exception

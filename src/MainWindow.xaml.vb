@@ -51,7 +51,7 @@ Partial Public Class MainWindow
     Dim sound As Boolean
 
     'xu ly banner
-    Dim path As String
+    Dim path As String = "C:\MKN_TV"
 
 
     ' xu ly deadlink
@@ -66,8 +66,8 @@ Partial Public Class MainWindow
     Dim sr As System.IO.StreamReader
 
     ' timer
-    Dim timer As System.Windows.Threading.DispatcherTimer
-    Dim timer3 As System.Windows.Threading.DispatcherTimer
+    Dim WithEvents timer As New System.Windows.Threading.DispatcherTimer With {.Interval = TimeSpan.FromSeconds(1)}
+    Dim WithEvents timer3 As New System.Windows.Threading.DispatcherTimer With {.Interval = TimeSpan.FromSeconds(3)}
     Dim timer4 As System.Windows.Threading.DispatcherTimer
     Dim timer5 As System.Windows.Threading.DispatcherTimer
     Dim timer7 As System.Windows.Threading.DispatcherTimer
@@ -89,7 +89,7 @@ Partial Public Class MainWindow
     Dim setradio As String
 
     ' System tray
-    Private m_NotifyIcon As NotifyIcon
+    Private WithEvents m_NotifyIcon As New NotifyIcon With {.Icon = System.Drawing.Icon.ExtractAssociatedIcon(System.Reflection.Assembly.GetExecutingAssembly().Location), .Text = "TeltaTec"}
     Dim WithEvents Myform As MainWindow
 
     Friend WithEvents ctm As System.Windows.Controls.ContextMenu

@@ -42,7 +42,7 @@ Partial Public Class MainWindow
     Friend WithEvents g3 As Grid
     Friend WithEvents dgf2 As DataGrid
 
-    Dim a As API
+    Dim a As API = New API()
     Dim cc As ChannelCollection
     Dim bc As BandwidthCollection
     Dim rbc As BandwidthCollection
@@ -73,11 +73,11 @@ Partial Public Class MainWindow
     Dim chid As String
     Dim ch As String
     Dim livbanwidth As String
-    Dim timer2 As System.Windows.Threading.DispatcherTimer
-    Dim timer8 As System.Windows.Threading.DispatcherTimer
-    Dim timer10 As System.Windows.Threading.DispatcherTimer
+    Dim WithEvents timer2 As New System.Windows.Threading.DispatcherTimer With {.Interval = TimeSpan.FromSeconds(5)}
+    Dim WithEvents timer8 As New System.Windows.Threading.DispatcherTimer
+    Dim WithEvents timer10 As New System.Windows.Threading.DispatcherTimer
     Dim ctr As Integer
-    Dim timer6 As System.Windows.Threading.DispatcherTimer
+    Dim WithEvents timer6 As New System.Windows.Threading.DispatcherTimer With {.Interval = TimeSpan.FromSeconds(10)}
     Dim ban As clsBannerCollection
     Dim id() As Integer
     Dim idleft() As Integer
@@ -820,4 +820,64 @@ Partial Public Class MainWindow
         End If
     End Sub
 
+#Region "Timers"
+    ''' <summary>
+    ''' The seek bar and the time follow the player, except while the seek bar's thumb is held.
+    ''' </summary>
+    Private Sub timer_Tick(ByVal sender As Object, ByVal e As EventArgs) Handles timer.Tick
+        If isDragging Then Exit Sub
+        If Ml.NaturalDuration.HasTimeSpan Then
+            seekbar.Maximum = Ml.NaturalDuration.TimeSpan.TotalSeconds
+        End If
+        seekbar.Value = Ml.Position.TotalSeconds
+        lbtime.Content = Ml.Position.ToString("hh\:mm\:ss")
+    End Sub
+
+    Private Sub timer2_Tick(ByVal sender As Object, ByVal e As EventArgs) Handles timer2.Tick
+        timer2.Stop()
+        lbChannelShow.Visibility = Visibility.Hidden
+    End Sub
+
+    Private Sub timer3_Tick(ByVal sender As Object, ByVal e As EventArgs) Handles timer3.Tick
+        timer3.Stop()
+        lbTop.Visibility = Visibility.Hidden
+    End Sub
+
+    ''' <summary>
+    ''' The next banner of the slideshow, the first again after the last.
+    ''' </summary>
+    Private Sub timer6_Tick(ByVal sender As Object, ByVal e As EventArgs) Handles timer6.Tick
+        If id Is Nothing Then Exit Sub
+        ctr = (ctr + 1) Mod id.Length
+        PlaySlideShow(id(ctr))
+    End Sub
+
+    ''' <summary>
+    ''' In full screen, the ads profile's StartIn after a channel starts: the first left and right
+    ''' banners; timer10 then changes them every AdsInterval.
+    ''' </summary>
+    Private Sub timer8_Tick(ByVal sender As Object, ByVal e As EventArgs) Handles timer8.Tick
+        timer8.Stop()
+        _intCurrentImageIndex1 = 0
+        _intCurrentImageIndex2 = 0
+        showbanner(imgbanner1, banleft, idleft(0))
+        showbanner(imgbanner2, banrigth, idrigth(0))
+        timer10.Start()
+    End Sub
+
+    Private Sub timer10_Tick(ByVal sender As Object, ByVal e As EventArgs) Handles timer10.Tick
+        _intCurrentImageIndex1 = (_intCurrentImageIndex1 + 1) Mod idleft.Length
+        _intCurrentImageIndex2 = (_intCurrentImageIndex2 + 1) Mod idrigth.Length
+        showbanner(imgbanner1, banleft, idleft(_intCurrentImageIndex1))
+        showbanner(imgbanner2, banrigth, idrigth(_intCurrentImageIndex2))
+    End Sub
+
+    Sub showbanner(ByVal img As Image, ByVal b As clsBannerCollection, ByVal adid As Integer)
+        Try
+            changeIcon(img, b.FindFileUrlbyID(adid))
+        Catch ex As Exception
+
+        End Try
+    End Sub
+#End Region
 End Class
