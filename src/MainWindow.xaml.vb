@@ -84,8 +84,8 @@ Partial Public Class MainWindow
     'Interval
     Dim baninterval As clsinterval
     'Always on top
-    Dim altop As String
-    Dim setray As String
+    Dim altop As String = "0"
+    Dim setray As String = "0"
     Dim setradio As String
 
     ' System tray
@@ -514,7 +514,7 @@ Partial Public Class MainWindow
         refreshlist()
     End Sub
 
-    Private Sub cmdhelp_Click(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs)
+    Private Sub cmdhelp_Click(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs) Handles cmdhelp.Click
         MsgBox("Ctrl+P" & vbTab & "Pause / Play (replay)" & vbNewLine &
                "Ctrl+N" & vbTab & "Next channel" & vbNewLine &
                "Ctrl+B" & vbTab & "Previous channel" & vbNewLine &
@@ -530,7 +530,7 @@ Partial Public Class MainWindow
                "Ctrl+Q" & vbTab & "Close", MsgBoxStyle.Information, "TeltaTec")
     End Sub
 
-    Private Sub cmdclose_Click(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs)
+    Private Sub cmdclose_Click(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs) Handles cmdclose.Click
         Me.Close()
     End Sub
 #End Region

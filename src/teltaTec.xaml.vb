@@ -880,4 +880,118 @@ Partial Public Class MainWindow
         End Try
     End Sub
 #End Region
+
+#Region "Tabs, window buttons, player and settings"
+    ''' <summary>
+    ''' Shows the chosen tab's panel, with its button's _shadow icon, and hides the others.
+    ''' </summary>
+    Private Sub tab_Click(ByVal sender As Object, ByVal e As RoutedEventArgs) Handles cmd1.Click, cmd2.Click, cmd3.Click, cmdsetting.Click
+        Dim buttons() As Object = {cmd1, cmd2, cmd3, cmdsetting}
+        Dim tabs() As Grid = {Tab1, Tab2, Tab3, Tab4}
+        Dim icons() As Image = {imgLive, imgReplay, imgFavo, imgsetting}
+        Dim names() As String = {"tvlive", "replay", "freevod", "setting"}
+        For i As Integer = 0 To 3
+            Dim chosen As Boolean = sender Is buttons(i)
+            tabs(i).Visibility = If(chosen, Visibility.Visible, Visibility.Hidden)
+            changeIcon(icons(i), "/teltatec;component/Images/" & names(i) & If(chosen, "_shadow.png", ".png"))
+        Next
+    End Sub
+
+    Private Sub closetab_Click(ByVal sender As Object, ByVal e As RoutedEventArgs) Handles cmdcloselive.Click, cmdcloseRplay.Click, cmdcloseFvo.Click, cmdclosesitting.Click
+        CType(CType(sender, FrameworkElement).Parent, UIElement).Visibility = Visibility.Hidden
+    End Sub
+
+    Private Sub cmdMin_Click(ByVal sender As Object, ByVal e As RoutedEventArgs) Handles cmdMin.Click
+        If chmi.IsChecked Then
+            tray_Click(sender, e)
+        Else
+            Me.WindowState = WindowState.Minimized
+        End If
+    End Sub
+
+    Private Sub cmdMax_Click(ByVal sender As Object, ByVal e As RoutedEventArgs) Handles cmdMax.Click
+        fullscr()
+    End Sub
+
+    Private Sub cmdsound_Click(ByVal sender As Object, ByVal e As RoutedEventArgs) Handles cmdsound.Click
+        soundmute(sender, Nothing)
+    End Sub
+
+    Private Sub cmdplaybt_Click(ByVal sender As Object, ByVal e As RoutedEventArgs) Handles cmdplaybt.Click
+        PlayButton()
+    End Sub
+
+    ''' <summary>
+    ''' Switches the live tab between all channels (DG) and the favourites (DGfavo).
+    ''' </summary>
+    Private Sub cmdshowlist_Click(ByVal sender As Object, ByVal e As RoutedEventArgs) Handles cmdshowlist.Click
+        showlist = Not showlist
+        DG.Visibility = If(showlist, Visibility.Hidden, Visibility.Visible)
+        DGfavo.Visibility = If(showlist, Visibility.Visible, Visibility.Hidden)
+    End Sub
+
+    ''' <summary>
+    ''' Opens the service's page of the button (facebook, twitter, like) in the browser.
+    ''' </summary>
+    Private Sub social_Click(ByVal sender As Object, ByVal e As RoutedEventArgs) Handles cmdfacebook.Click, cmdtwitter.Click, cmdlike.Click
+        If InternetConnectionCheck.IsInternetConnected() = False Then
+            MsgBox("Your Connection is down!" & vbNewLine & "Please, check your connection and try again!", 16, "TeltaTec")
+        Else
+            System.Diagnostics.Process.Start("http://tvservice.example/" & CType(sender, FrameworkElement).Name.Substring(3))
+        End If
+    End Sub
+
+    Private Sub chkauto_Checked(ByVal sender As Object, ByVal e As RoutedEventArgs) Handles chkauto.Checked, chkauto.Unchecked
+        chkend = chkauto.IsChecked
+    End Sub
+
+    ''' <summary>
+    ''' While chkauto is checked, a replayed hour that ends goes on with the next hour.
+    ''' </summary>
+    Private Sub Ml_MediaEnded(ByVal sender As Object, ByVal e As RoutedEventArgs) Handles Ml.MediaEnded
+        If chkend And tab = 2 Then
+            NextChannel()
+        End If
+    End Sub
+
+    Private Sub chal_Checked(ByVal sender As Object, ByVal e As RoutedEventArgs) Handles chal.Checked, chal.Unchecked
+        Me.Topmost = chal.IsChecked
+        altop = If(chal.IsChecked, "1", "0")
+    End Sub
+
+    Private Sub chmi_Checked(ByVal sender As Object, ByVal e As RoutedEventArgs) Handles chmi.Checked, chmi.Unchecked
+        setray = If(chmi.IsChecked, "1", "0")
+    End Sub
+
+    Private Sub rfull_Checked(ByVal sender As Object, ByVal e As RoutedEventArgs) Handles rfull.Checked
+        radio = 1
+        fullscr()
+    End Sub
+
+    Private Sub rmini_Checked(ByVal sender As Object, ByVal e As RoutedEventArgs) Handles rmini.Checked
+        radio = 2
+        Me.WindowState = WindowState.Minimized
+    End Sub
+
+    Private Sub rnot_Checked(ByVal sender As Object, ByVal e As RoutedEventArgs) Handles rnot.Checked
+        radio = 3
+        closefullscr()
+    End Sub
+
+    Private Sub imgbuttonplay_MouseEnter(ByVal sender As Object, ByVal e As System.Windows.Input.MouseEventArgs) Handles imgbuttonplay.MouseEnter
+        changeIcon(imgbuttonplay, "/teltatec;component/Images/buttonplayover.png")
+    End Sub
+
+    Private Sub imgbuttonplay_MouseLeave(ByVal sender As Object, ByVal e As System.Windows.Input.MouseEventArgs) Handles imgbuttonplay.MouseLeave
+        changeIcon(imgbuttonplay, "/teltatec;component/Images/buttonplay.png")
+    End Sub
+
+    Private Sub imgshowlist_MouseEnter(ByVal sender As Object, ByVal e As System.Windows.Input.MouseEventArgs) Handles imgshowlist.MouseEnter
+        changeIcon(imgshowlist, "/teltatec;component/Images/showlistover.png")
+    End Sub
+
+    Private Sub imgshowlist_MouseLeave(ByVal sender As Object, ByVal e As System.Windows.Input.MouseEventArgs) Handles imgshowlist.MouseLeave
+        changeIcon(imgshowlist, "/teltatec;component/Images/showlist.png")
+    End Sub
+#End Region
 End Class
