@@ -418,8 +418,8 @@ Partial Public Class MainWindow
                     End If
                 ElseIf tab = 4 Then ' Tab Free VOD
                     'Free VOD 
-                    If Not Me.IsEnabled Then
-                        ' The Free VOD step runs only while the window is disabled.
+                    If Me.IsEnabled Then
+                        ' The Free VOD step runs only while the window is enabled.
                         If indxtab4 = 0 Then
                             indxtab4 = dgf1.Items.Count - 1
                             cbochapter.SelectedIndex = indxtab4

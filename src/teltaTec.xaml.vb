@@ -169,9 +169,9 @@ Partial Public Class MainWindow
 
             ElseIf tab = 4 Then
 
-                ' Chapters only advance while the window is disabled, and each new chapter starts
-                ' with ban 0.
-                If Me.IsEnabled = False Then
+                ' Chapters advance while the window is enabled, and each new chapter starts with
+                ' ban 0.
+                If Me.IsEnabled = True Then
                     If cbochapter.Items.Count - 1 = indxtab4 Then
 
                         indxtab4 = 0
@@ -992,6 +992,88 @@ Partial Public Class MainWindow
 
     Private Sub imgshowlist_MouseLeave(ByVal sender As Object, ByVal e As System.Windows.Input.MouseEventArgs) Handles imgshowlist.MouseLeave
         changeIcon(imgshowlist, "/teltatec;component/Images/showlist.png")
+    End Sub
+#End Region
+
+#Region "Free VOD"
+    Private Sub cbocategory_SelectionChanged(ByVal sender As Object, ByVal e As SelectionChangedEventArgs) Handles cbocategory.SelectionChanged
+        addtoDatagrid(False, cbocategory.SelectedValue)
+        changgird("g2")
+    End Sub
+
+    Private Sub cmdseemore_Click(ByVal sender As Object, ByVal e As RoutedEventArgs) Handles cmdseemore.Click
+        addtoDatagrid(True, cbocategory.SelectedValue)
+        changgird("g3")
+    End Sub
+
+    Private Sub dgf2_SelectionChanged(ByVal sender As Object, ByVal e As SelectionChangedEventArgs) Handles dgf2.SelectionChanged
+        If dgf2.SelectedIndex = -1 Then Exit Sub
+        addtoDatagrid(False, dgf2.SelectedValue)
+        changgird("g2")
+    End Sub
+
+    ''' <summary>
+    ''' The chosen video's details and bitrates; cbochapter gets the same videos, this one chosen.
+    ''' </summary>
+    Private Sub dgf1_SelectionChanged(ByVal sender As Object, ByVal e As SelectionChangedEventArgs) Handles dgf1.SelectionChanged
+        If dgf1.SelectedIndex = -1 Then Exit Sub
+        addstring(dgf1.SelectedValue)
+        addtocboFreeVODbandwith(dgf1.SelectedValue, False)
+        cbochapter.ItemsSource = fd
+        cbochapter.SelectedIndex = dgf1.SelectedIndex
+        changgird("g1")
+    End Sub
+
+    ''' <summary>
+    ''' Shows the chapter's details and bitrates; it plays nothing by itself.
+    ''' </summary>
+    Private Sub cbochapter_SelectionChanged(ByVal sender As Object, ByVal e As SelectionChangedEventArgs) Handles cbochapter.SelectionChanged
+        If cbochapter.SelectedIndex = -1 Then Exit Sub
+        indxtab4 = cbochapter.SelectedIndex
+        addstring(cbochapter.SelectedValue)
+        addtocboFreeVODbandwith(cbochapter.SelectedValue, True)
+    End Sub
+
+    Private Sub cbofbitrate_SelectionChanged(ByVal sender As Object, ByVal e As SelectionChangedEventArgs) Handles cbofbitrate.SelectionChanged
+        If tab = 4 And fdchek Then
+            playFreeVOD(cbochapter.SelectedValue, If(cbofbitrate.SelectedValue, 0))
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' Plays the chosen chapter; as the replay does, the lists' selections are cleared so that
+    ''' their handlers leave the player alone.
+    ''' </summary>
+    Private Sub cmdFeplay_Click(ByVal sender As Object, ByVal e As RoutedEventArgs) Handles cmdFeplay.Click
+        If cbochapter.SelectedIndex = -1 Then Exit Sub
+        showml()
+        tab = 4
+        playFreeVOD(cbochapter.SelectedValue, If(cbofbitrate1.SelectedValue, 0))
+        seekbar.Value = 0
+        seekbar.IsEnabled = True
+        cmdplaybt.IsEnabled = True
+        DG.SelectedIndex = -1
+        DGfavo.SelectedIndex = -1
+    End Sub
+
+    Private Sub cmdback_Click(ByVal sender As Object, ByVal e As RoutedEventArgs) Handles cmdback.Click
+        changgird("g2")
+    End Sub
+
+    Private Sub cmdFeplay_MouseEnter(ByVal sender As Object, ByVal e As System.Windows.Input.MouseEventArgs) Handles cmdFeplay.MouseEnter
+        changeIcon(imgFeplay, "/teltatec;component/Images/feplayover.png")
+    End Sub
+
+    Private Sub cmdFeplay_MouseLeave(ByVal sender As Object, ByVal e As System.Windows.Input.MouseEventArgs) Handles cmdFeplay.MouseLeave
+        changeIcon(imgFeplay, "/teltatec;component/Images/feplay.png")
+    End Sub
+
+    Private Sub imgback_MouseEnter(ByVal sender As Object, ByVal e As System.Windows.Input.MouseEventArgs) Handles imgback.MouseEnter
+        changeIcon(imgback, "/teltatec;component/Images/backover.png")
+    End Sub
+
+    Private Sub imgback_MouseLeave(ByVal sender As Object, ByVal e As System.Windows.Input.MouseEventArgs) Handles imgback.MouseLeave
+        changeIcon(imgback, "/teltatec;component/Images/back.png")
     End Sub
 #End Region
 End Class
