@@ -485,6 +485,7 @@ Partial Public Class MainWindow
     Private Sub chk_click(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs)
         If check Or uncheck Then
             check = False
+            uncheck = False
             togglefavorite(CType(sender, System.Windows.Controls.CheckBox).DataContext.PlaylistID)
         End If
     End Sub
@@ -507,7 +508,7 @@ Partial Public Class MainWindow
 
     ''' <summary>
     ''' Adds the channel of that playlist to the user's favourites or takes it out, then reloads both
-    ''' lists (refreshlist clears uncheck).
+    ''' lists.
     ''' </summary>
     Sub togglefavorite(ByVal pid As Integer)
         If a.addFavorite(usrname, pid) = -1 Then Exit Sub

@@ -93,9 +93,9 @@ Public Class ServiceTests
         Assert.Equal(Date.Now.Hour, a.GetReplayTime("htv7", bid, Date.Today.ToString("yyyy-MM-dd")).Count)
         Assert.Empty(a.GetReplayTime("htv7", bid, Date.Today.AddDays(1).ToString("yyyy-MM-dd")))
         Assert.Empty(a.GetReplayTime("vtv2", 2, yesterday.ToString("yyyy-MM-dd")))
-        Assert.StartsWith(apiurl, a.GetReplayPlaylist("htv7", bid, yesterday, Convert.ToDateTime("10:00 PM")))
-        Assert.Equal("", a.GetReplayPlaylist("htv7", bid, Date.Today.AddDays(1), Convert.ToDateTime("10:00 AM")))
-        Assert.Equal("", a.GetReplayPlaylist("htv7", bid, Date.Today.AddDays(-8), Convert.ToDateTime("10:00 AM")))
+        Assert.StartsWith(apiurl, a.GetReplayPlaylist("htv7", bid, yesterday, yesterday.AddHours(22)))
+        Assert.Equal("", a.GetReplayPlaylist("htv7", bid, Date.Today.AddDays(1), yesterday.AddHours(10)))
+        Assert.Equal("", a.GetReplayPlaylist("htv7", bid, Date.Today.AddDays(-8), yesterday.AddHours(10)))
     End Sub
 
     <Fact>
@@ -157,6 +157,7 @@ Public Class ServiceTests
     <Fact>
     Public Sub ConnectionIsUpOnlyWhileTheServiceAnswers()
         Assert.True(InternetConnectionCheck.IsInternetConnected())
+        Assert.True(pingDomain())
         apiurl = "http://localhost:" & FreePort() & "/"
         Assert.False(InternetConnectionCheck.IsInternetConnected())
         Assert.Empty(a.GetFreeVODCategory())
