@@ -245,7 +245,6 @@ Partial Public Class LoginForm
                     sw.Close()
                     Fs.Close()
                 Catch ex As Exception
-                    Exit Sub
                 End Try
 
             Else
@@ -259,7 +258,6 @@ Partial Public Class LoginForm
                     sw.Close()
                     Fs.Close()
                 Catch ex As Exception
-                    Exit Sub
                 End Try
 
              
@@ -418,9 +416,10 @@ Partial Public Class LoginForm
     Private Sub BackgroundWorker1_DoWork(sender As Object, e As System.ComponentModel.DoWorkEventArgs) Handles BackgroundWorker1.DoWork
 
 
+        Dim rs As HttpWebResponse = Nothing
+        Dim outFile As FileStream = Nothing
         Try
             Dim rq As HttpWebRequest
-            Dim rs As HttpWebResponse
 
             Try
                 rq = WebRequest.Create(downloadUri)
@@ -440,7 +439,7 @@ Partial Public Class LoginForm
             Dim textUpdater As ChangeTextsSafe = New ChangeTextsSafe(AddressOf ChangeTexts)
             Me.Dispatcher.Invoke(textUpdater, total_size, 0, 0, 0)
 
-            Dim outFile As FileStream = New FileStream("C:\MKN_TV\" & whereToSave, FileMode.Create)
+            outFile = New FileStream("C:\MKN_TV\" & whereToSave, FileMode.Create)
             Dim read As Long
             Dim stpw As Stopwatch = New Stopwatch
             Dim last_point As Long
@@ -454,8 +453,8 @@ Partial Public Class LoginForm
                 read = (rs.GetResponseStream).Read(bytes, 0, bytes.Length)
                 current += read
 
-                percentage = ((last_point * 100)) / total_size
-                Me.Dispatcher.Invoke(textUpdater, total_size, last_point, percentage, speed)
+                percentage = ((current * 100)) / total_size
+                Me.Dispatcher.Invoke(textUpdater, total_size, current, percentage, speed)
 
                 If read = 0 Then
                     Exit While
@@ -466,8 +465,8 @@ Partial Public Class LoginForm
 
                 speed_counter += 1
                 If speed_counter >= 50 Then
+                    speed = (current - last_point) / (stpw.ElapsedMilliseconds / 1000)
                     last_point = current
-                    speed = last_point / (stpw.ElapsedMilliseconds / 1000)
                     stpw.Reset()
                     speed_counter = 0
                 End If
@@ -488,6 +487,10 @@ Partial Public Class LoginForm
             Me.Dispatcher.Invoke(DC, False)
 
         Catch ex As Exception
+            If outFile IsNot Nothing Then outFile.Close()
+            If rs IsNot Nothing Then rs.Close()
+            Dim onComplete As DownloadCompleteSafe = New DownloadCompleteSafe(AddressOf DownloadComplete)
+            Me.Dispatcher.Invoke(onComplete, True)
             Exit Sub
         End Try
 

@@ -284,7 +284,7 @@ Partial Public Class MainWindow
                     If livbanwidth = "0" Then
 
 
-                        If Not temp = "" Then
+                        If Not temp = "" AndAlso bc.FindBandwidthByID(temp) IsNot Nothing Then
 
                             cbobandwith.Text = bc.FindBandwidthByID(temp).BandwidthName
                         Else
@@ -436,8 +436,9 @@ Partial Public Class MainWindow
 
                 Next
                 If itemexist = False Then
-                    ' A livbanwidth of "0" falls back to temp, the last quality that was not "0".
-                    If livbanwidth = "0" Then
+                    ' A livbanwidth of "0" falls back to temp, the last quality that was not "0",
+                    ' when this channel offers it.
+                    If livbanwidth = "0" AndAlso bc.FindBandwidthByID(temp) IsNot Nothing Then
 
                         cbobandwith.Text = bc.FindBandwidthByID(temp).BandwidthName
                         livbanwidth = cbobandwith.SelectedValue

@@ -619,6 +619,7 @@ Partial Public Class MainWindow
                 cbobandwith.SelectedValuePath = "BandwidthID"
             End If
             f = True
+            If cc.SelectedChannel Is Nothing Then Exit Sub
 
             cbobandwith.Text = bc.FindBandwidthByID(cc.SelectedChannel.DefaultBandwidthID).BandwidthName
 
