@@ -163,7 +163,7 @@ Partial Public Class MainWindow
                 ' While f8 is False, DG_SelectionChanged skips the player and bandwidth setup, so
                 ' filling the list does not start playback.
                 f8 = False
-                cc = a.GetChannelList(usrname)
+                cc = apiClient.GetChannelList(usrname)
                 For Each c As Channel In cc
                     DG.Items.Add(c)
                 Next
@@ -171,7 +171,7 @@ Partial Public Class MainWindow
                 DG.Columns(0).Width = 145
             Catch ex As Exception
             End Try
-            replaycc = a.GetReplayableChannelList
+            replaycc = apiClient.GetReplayableChannelList
             cbochannel.ItemsSource = replaycc
             cbochannel.DisplayMemberPath = "ChannelName"
             cbochannel.SelectedValuePath = "ChannelID"
@@ -179,7 +179,7 @@ Partial Public Class MainWindow
             ' the bitrate list.
             cbochannel.SelectedIndex = 0
             Try
-                Dim fcc As FavoriteCollection = a.GetFavorite(usrname)
+                Dim fcc As FavoriteCollection = apiClient.GetFavorite(usrname)
                 For Each c As Favorite In fcc
                     DGfavo.Items.Add(c)
 
@@ -196,7 +196,7 @@ Partial Public Class MainWindow
             playicon.Source = myicon
             Me.WindowState = WindowState.Normal
             If Me.IsLoaded Then
-                clips = a.GetClips(usrname)
+                clips = apiClient.GetClips(usrname)
                 addclip()
             End If
         Catch ex As Exception
@@ -206,7 +206,7 @@ Partial Public Class MainWindow
 
     Private Sub DG_SelectionChanged(ByVal sender As Object, ByVal e As System.Windows.Controls.SelectionChangedEventArgs) Handles DG.SelectionChanged
         internetchecking()
-        cc = a.GetChannelList(usrname)
+        cc = apiClient.GetChannelList(usrname)
         ' Other handlers set DG.SelectedIndex to -1 when they take over playback. This exit keeps
         ' that reset from touching the player.
         If DG.SelectedIndex = -1 Then
@@ -234,7 +234,7 @@ Partial Public Class MainWindow
         tab = 1
         sendchannelid = CType(DG.SelectedItem, Channel).ChannelID
 
-        pro = a.GetAdsProfile(cc.FindChannelByID(CType(DG.SelectedItem, Channel).ChannelID).ProfileID)
+        pro = apiClient.GetAdsProfile(cc.FindChannelByID(CType(DG.SelectedItem, Channel).ChannelID).ProfileID)
 
         ' The ads profile values are used as milliseconds.
         timer8.Interval = TimeSpan.FromMilliseconds(pro.StartIn())
@@ -247,7 +247,7 @@ Partial Public Class MainWindow
             ' swapped stops the intermediate selection from starting a stream.
             f = False
             If cc.SelectedChannel IsNot Nothing Then
-                bc = a.GetChannelBandwidth(cc.SelectedChannelID) 'update cbobandwidth when channel changed
+                bc = apiClient.GetChannelBandwidth(cc.SelectedChannelID) 'update cbobandwidth when channel changed
                 cbobandwith.ItemsSource = bc
                 cbobandwith.DisplayMemberPath = "BandwidthName"
                 cbobandwith.SelectedValuePath = "BandwidthID"
@@ -321,15 +321,15 @@ Partial Public Class MainWindow
             Try
                 If f = True Then
                     cc.SelectedChannelID = CType(DG.SelectedItem, Channel).ChannelID
-                    bc = a.GetChannelBandwidth(cc.SelectedChannelID)
+                    bc = apiClient.GetChannelBandwidth(cc.SelectedChannelID)
                     ' livbanwidth is brought up to date before the playlist is requested, because
                     ' the request uses it.
                     If livbanwidth <> cbobandwith.SelectedValue Then
                         livbanwidth = cbobandwith.SelectedValue
                     End If
-                    Ml.Source = New Uri(a.GetChannelPlaylist(CType(DG.SelectedItem, Channel).ChannelID, livbanwidth, playlistid))
+                    Ml.Source = New Uri(apiClient.GetChannelPlaylist(CType(DG.SelectedItem, Channel).ChannelID, livbanwidth, playlistid))
 
-                    Debug.WriteLine(a.GetChannelPlaylist(CType(DG.SelectedItem, Channel).ChannelID, livbanwidth, playlistid))
+                    Debug.WriteLine(apiClient.GetChannelPlaylist(CType(DG.SelectedItem, Channel).ChannelID, livbanwidth, playlistid))
                     Ml.Play()
                     livbanwidth = cbobandwith.SelectedValue
                     'quality show label'
@@ -349,11 +349,11 @@ Partial Public Class MainWindow
             Try
                 If f = True Then
                     cc.SelectedChannelID = CType(DGfavo.SelectedItem, Favorite).ChannelID
-                    bc = a.GetChannelBandwidth(cc.SelectedChannelID)
+                    bc = apiClient.GetChannelBandwidth(cc.SelectedChannelID)
                     If livbanwidth <> cbobandwith.SelectedValue Then
                         livbanwidth = cbobandwith.SelectedValue
                     End If
-                    Ml.Source = New Uri(a.GetChannelPlaylist(CType(DGfavo.SelectedItem, Favorite).ChannelID, livbanwidth, playlistid))
+                    Ml.Source = New Uri(apiClient.GetChannelPlaylist(CType(DGfavo.SelectedItem, Favorite).ChannelID, livbanwidth, playlistid))
                     Ml.Play()
                     livbanwidth = cbobandwith.SelectedValue
                     'quality show label'
@@ -389,7 +389,7 @@ Partial Public Class MainWindow
         ' Clearing DG makes DG_SelectionChanged exit at its -1 check instead of switching back to
         ' a live channel.
         DG.SelectedIndex = -1
-        cc = a.GetChannelList(usrname)
+        cc = apiClient.GetChannelList(usrname)
         cmdplaybt.IsEnabled = False
         seekbar.IsEnabled = False
         seekbar.Value = 0 'reset seekbar
@@ -403,7 +403,7 @@ Partial Public Class MainWindow
         Try
             cc.SelectedChannelID = CType(DGfavo.SelectedItem, Favorite).ChannelID
             sendchannelid = CType(DGfavo.SelectedItem, Favorite).ChannelID
-            pro = a.GetAdsProfile(cc.FindAdsProfileIDbychannelID(cc.SelectedChannelID))
+            pro = apiClient.GetAdsProfile(cc.FindAdsProfileIDbychannelID(cc.SelectedChannelID))
             timer8.Interval = TimeSpan.FromMilliseconds(pro.StartIn())
             timer10.Interval = TimeSpan.FromMilliseconds(pro.AdsInterval())
             addimagetobanner()
@@ -411,7 +411,7 @@ Partial Public Class MainWindow
             ' Text assignment below.
             f = False
             If cc.SelectedChannel IsNot Nothing Then
-                bc = a.GetChannelBandwidth(CType(DGfavo.SelectedItem, Favorite).ChannelID) 'update cbobandwidth when channel changed
+                bc = apiClient.GetChannelBandwidth(CType(DGfavo.SelectedItem, Favorite).ChannelID) 'update cbobandwidth when channel changed
                 cbobandwith.ItemsSource = bc
                 cbobandwith.DisplayMemberPath = "BandwidthName"
                 cbobandwith.SelectedValuePath = "BandwidthID"
@@ -460,10 +460,9 @@ Partial Public Class MainWindow
 #End Region
 #Region "Replay TV"
     Private Sub cbochannel_SelectionChanged(ByVal sender As Object, ByVal e As System.Windows.Controls.SelectionChangedEventArgs) Handles cbochannel.SelectionChanged
-        Dim a As New API()
         Dim cc As New ChannelCollection
         Dim favoritecc As New BandwidthCollection
-        cc = a.GetReplayableChannelList
+        cc = apiClient.GetReplayableChannelList
         ' f2 is cleared so that rebuilding cbobitrate does not restart a replay through
         ' cbobitrate_SelectionChanged. cmdplay_Click sets it again.
         f2 = False
@@ -475,7 +474,7 @@ Partial Public Class MainWindow
             cbobitrate.Items.Clear()
             If cc.SelectedChannel IsNot Nothing Then
 
-                favoritecc = a.GetReplayBandwidth(cc.SelectedChannelID)
+                favoritecc = apiClient.GetReplayBandwidth(cc.SelectedChannelID)
                 For Each B As Bandwidth In favoritecc
 
                     cbobitrate.Items.Add(B.BandwidthName)
@@ -502,14 +501,14 @@ Partial Public Class MainWindow
             MsgBox("Cannot Replay this time! " & vbCrLf & "Please,Select again!", MsgBoxStyle.Information, "TeltaTec")
         Else
             showml()
-            cc = a.GetChannelList(usrname)
+            cc = apiClient.GetChannelList(usrname)
             If internet Then
 
             Else
                 Dim replaycc As New ChannelCollection
                 Dim bc As New BandwidthCollection
                 Dim myicon As New BitmapImage
-                replaycc = a.GetReplayableChannelList()
+                replaycc = apiClient.GetReplayableChannelList()
                 Try
                     indxtab2 = cbotime.Items.IndexOf(cbotime.SelectedItem)
                     f5 = True
@@ -527,16 +526,16 @@ Partial Public Class MainWindow
                         Dim dat1 As Date = dp.SelectedDate
                         ch = cbochannel.SelectedValue
                         sendchannelid = ch
-                        pro = a.GetAdsProfile(cc.FindAdsProfileIDbychannelID(ch))
+                        pro = apiClient.GetAdsProfile(cc.FindAdsProfileIDbychannelID(ch))
                         timer8.Interval = TimeSpan.FromMilliseconds(pro.StartIn())
                         timer10.Interval = TimeSpan.FromMilliseconds(pro.AdsInterval())
                         addimagetobanner()
-                        bc = a.GetReplayBandwidth(ch)
+                        bc = apiClient.GetReplayBandwidth(ch)
                         ' The time text is parsed with Convert.ToDateTime, so it must be in a
                         ' format the current culture accepts.
                         Dim mytime As Date = Convert.ToDateTime(cbotime.Text)
 
-                        Ml.Source = New Uri(a.GetReplayPlaylist(ch, bc.FindBandwidthID(cbobitrate.SelectedItem), dat1, mytime))
+                        Ml.Source = New Uri(apiClient.GetReplayPlaylist(ch, bc.FindBandwidthID(cbobitrate.SelectedItem), dat1, mytime))
                         ' A WPF MediaElement obeys Play() from code only when LoadedBehavior is
                         ' Manual.
                         ml.LoadedBehavior = MediaState.Manual
@@ -582,10 +581,9 @@ Partial Public Class MainWindow
     Private Sub cbobitrate_SelectionChanged(ByVal sender As Object, ByVal e As System.Windows.Controls.SelectionChangedEventArgs) Handles cbobitrate.SelectionChanged
 
 
-        Dim a As New API()
         Dim cc As New ChannelCollection
         Dim favoritecc As New BandwidthCollection
-        cc = a.GetReplayableChannelList
+        cc = apiClient.GetReplayableChannelList
         Try
             replayshow()
             ' A bitrate change replays immediately only after cmdplay_Click has started a replay
@@ -593,8 +591,8 @@ Partial Public Class MainWindow
             If f2 = True Then
                 Dim dat As Date = dp.SelectedDate
                 Dim d As Date = Convert.ToDateTime(cbotime.Text)
-                favoritecc = a.GetReplayBandwidth(ch)
-                Ml.Source = New Uri(a.GetReplayPlaylist(ch, favoritecc.FindBandwidthID(cbobitrate.SelectedItem), dat, d))
+                favoritecc = apiClient.GetReplayBandwidth(ch)
+                Ml.Source = New Uri(apiClient.GetReplayPlaylist(ch, favoritecc.FindBandwidthID(cbobitrate.SelectedItem), dat, d))
                 ml.LoadedBehavior = MediaState.Manual
                 ml.UnloadedBehavior = MediaState.Manual
                 Ml.Play()

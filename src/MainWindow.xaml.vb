@@ -239,7 +239,7 @@ Partial Public Class MainWindow
         Try
             ' The favourite sent is the one in playlistid; the selected row is only checked to
             ' exist.
-            Dim i As Integer = a.addFavorite(usrname, playlistid)
+            Dim i As Integer = apiClient.addFavorite(usrname, playlistid)
             ' A result of -1 leaves both lists as they are; 0 reloads without a message; any other
             ' value shows the connection message and still reloads.
             If i = -1 Then Exit Sub
@@ -254,13 +254,13 @@ Partial Public Class MainWindow
             DG.Items.Clear()
 
             Try
-                Favo = a.GetFavorite(usrname)
+                Favo = apiClient.GetFavorite(usrname)
                 ' The loop variables f and c are new locals that hide the Boolean field f and the
                 ' Integer field c; those fields are not changed here.
                 For Each f As Favorite In Favo
                     DGfavo.Items.Add(f)
                 Next
-                cc = a.GetChannelList(usrname)
+                cc = apiClient.GetChannelList(usrname)
                 For Each c As Channel In cc
                     DG.Items.Add(c)
                 Next
@@ -325,7 +325,7 @@ Partial Public Class MainWindow
         ' Cc here is a local, and VB names ignore case, so it hides the field cc. The field keeps
         ' its older list, which Backchannel still uses to look up ad profiles and channel names.
         ' This call is outside the Try, so a failure here reaches the caller.
-        Dim Cc As ChannelCollection = a.GetChannelList(usrname)
+        Dim Cc As ChannelCollection = apiClient.GetChannelList(usrname)
         uncheck = False
         Try
             DG.Items.Clear()
@@ -335,7 +335,7 @@ Partial Public Class MainWindow
             ' DGfavo is cleared before GetFavorite, so if that call fails the favourite list stays
             ' empty and the error is dropped.
             DGfavo.Items.Clear()
-            Favo = a.GetFavorite(usrname)
+            Favo = apiClient.GetFavorite(usrname)
             For Each f As Favorite In Favo
                 DGfavo.Items.Add(f)
             Next
@@ -389,13 +389,13 @@ Partial Public Class MainWindow
                     sendchannelid = idrpl
                     ' The ad profile is found through the field cc. StartIn and AdsInterval are
                     ' milliseconds, so a value of 5000 gives a 5-second timer.
-                    pro = a.GetAdsProfile(cc.FindAdsProfileIDbychannelID(idrpl))
+                    pro = apiClient.GetAdsProfile(cc.FindAdsProfileIDbychannelID(idrpl))
                     timer8.Interval = TimeSpan.FromMilliseconds(pro.StartIn)
                     timer10.Interval = TimeSpan.FromMilliseconds(pro.AdsInterval)
                     ' The ad timers and banner images are set for the new channel before the
                     ' stream starts.
                     addimagetobanner()
-                    rbc = a.GetReplayBandwidth(idrpl)
+                    rbc = apiClient.GetReplayBandwidth(idrpl)
                     Dim timerpl As Date = Convert.ToDateTime(cbotime.Items.Item(indxtab2))
                     lbChannelShow.Visibility = System.Windows.Visibility.Visible
                     ' The label reads "Replay", the channel name, the bitrate in brackets, the
@@ -404,7 +404,7 @@ Partial Public Class MainWindow
                     timer2.Start()
                     ' The playlist is asked for with the date from dp, the time at indxtab2 and
                     ' the bandwidth ID matching the chosen bitrate.
-                    ml.Source = New Uri(a.GetReplayPlaylist(idrpl, rbc.FindBandwidthID(CType(cbobitrate.SelectedItem, String)), daterpl, timerpl))
+                    ml.Source = New Uri(apiClient.GetReplayPlaylist(idrpl, rbc.FindBandwidthID(CType(cbobitrate.SelectedItem, String)), daterpl, timerpl))
                     ml.Play()
 
                 ElseIf tab = 3 Then ' Tab Favorite 
@@ -511,7 +511,7 @@ Partial Public Class MainWindow
     ''' lists.
     ''' </summary>
     Sub togglefavorite(ByVal pid As Integer)
-        If a.addFavorite(usrname, pid) = -1 Then Exit Sub
+        If apiClient.addFavorite(usrname, pid) = -1 Then Exit Sub
         refreshlist()
     End Sub
 

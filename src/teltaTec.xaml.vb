@@ -42,7 +42,7 @@ Partial Public Class MainWindow
     Friend WithEvents g3 As Grid
     Friend WithEvents dgf2 As DataGrid
 
-    Dim a As API = New API()
+    Dim apiClient As API = New API()
     Dim cc As ChannelCollection
     Dim bc As BandwidthCollection
     Dim rbc As BandwidthCollection
@@ -140,18 +140,18 @@ Partial Public Class MainWindow
                 ' assignment does not change.
                 Dim ch As String = cbochannel.SelectedValue
                 sendchannelid = ch
-                pro = a.GetAdsProfile(cc.FindAdsProfileIDbychannelID(ch))
+                pro = apiClient.GetAdsProfile(cc.FindAdsProfileIDbychannelID(ch))
                 ' Both profile values are in milliseconds.
                 timer8.Interval = TimeSpan.FromMilliseconds(pro.StartIn)
                 timer10.Interval = TimeSpan.FromMilliseconds(pro.AdsInterval)
                 addimagetobanner()
-                rbc = a.GetReplayBandwidth(ch)
+                rbc = apiClient.GetReplayBandwidth(ch)
                 Dim m As Date = Convert.ToDateTime(cbotime.Items(indxtab2))
                 lbChannelShow.Visibility = Visibility.Visible
                 lbChannelShow.Content = "Replay " & cc.FindChannelByID(cbochannel.SelectedValue).ChannelName & " (" & (clearban(cbobitrate.SelectedItem)) & ")" & " " & Format(dp.SelectedDate, "dd-MMM-yy") & " " & cbotime.SelectedItem
 
                 timer2.Start()
-                Ml.Source = New Uri(a.GetReplayPlaylist(ch, rbc.FindBandwidthID(cbobitrate.SelectedItem), c, m))
+                Ml.Source = New Uri(apiClient.GetReplayPlaylist(ch, rbc.FindBandwidthID(cbobitrate.SelectedItem), c, m))
 
                 Ml.Play()
             ElseIf tab = 3 Then
@@ -195,9 +195,8 @@ Partial Public Class MainWindow
 
     End Sub
     ''' <summary>
-    ''' Inside this function a is the string parameter, not the API field. A value starting with "("
-    ''' keeps its next four characters, so "(512k)" becomes "512k" and "(1.5Mb)" becomes "1.5M".
-    ''' Anything else is returned unchanged.
+    ''' A value starting with "(" keeps its next four characters, so "(512k)" becomes "512k" and
+    ''' "(1.5Mb)" becomes "1.5M". Anything else is returned unchanged.
     ''' </summary>
     Function clearban(ByVal a As String) As String
 
@@ -338,7 +337,7 @@ Partial Public Class MainWindow
 
             Dim ch As ChannelCollection
             Dim Image As Windows.Media.Imaging.BitmapImage = New Windows.Media.Imaging.BitmapImage
-            ch = a.GetChannelList(usrname)
+            ch = apiClient.GetChannelList(usrname)
 
             Dim bc As New BandwidthCollection
             f6 = False
@@ -416,13 +415,13 @@ Partial Public Class MainWindow
 
         Try
 
-            rbc = a.GetReplayBandwidth(ch)
+            rbc = apiClient.GetReplayBandwidth(ch)
             c = rbc.FindBandwidthID(cbobitrate.SelectedItem)
             f1 = True
             If f1 = True Then
                 Dim d As Date = dp.SelectedDate
                 Dim rt As Dictionary(Of Date, String)
-                rt = a.GetReplayTime(ch, c, d.ToString("yyyy-MM-dd"))
+                rt = apiClient.GetReplayTime(ch, c, d.ToString("yyyy-MM-dd"))
 
                 For Each k As KeyValuePair(Of Date, String) In rt
                     Dim nt As String = Format(Convert.ToDateTime(k.Value), "hh:mm tt")
@@ -465,7 +464,7 @@ Partial Public Class MainWindow
         Try
 
 
-            ban = a.GetBanner(usrname, myscreensize)
+            ban = apiClient.GetBanner(usrname, myscreensize)
             Dim c As Integer = -1
             Dim i As clsBanner
             For Each i In ban
@@ -501,7 +500,7 @@ Partial Public Class MainWindow
         Dim cl As Integer = -1
         ' pro must already be set. Right banners are filtered by sendchannelid, left banners by no
         ' channel.
-        banrigth = a.GetallBanner(usrname, myscreensize, sendchannelid, pro.RigthPartID)
+        banrigth = apiClient.GetallBanner(usrname, myscreensize, sendchannelid, pro.RigthPartID)
 
 
         For Each bn1 In banrigth
@@ -510,7 +509,7 @@ Partial Public Class MainWindow
             Me.idrigth(cr) = bn1.Adid
         Next
 
-        banleft = a.GetallBanner(usrname, myscreensize, "", pro.LeftPartID)
+        banleft = apiClient.GetallBanner(usrname, myscreensize, "", pro.LeftPartID)
         For Each bn2 In banleft
             cl = cl + 1
             ReDim Preserve Me.idleft(cl)
@@ -555,7 +554,7 @@ Partial Public Class MainWindow
             chid = cc.SelectedChannelID
             If cc.SelectedChannel IsNot Nothing Then
                 f = False
-                bc = a.GetChannelBandwidth(cc.SelectedChannelID)
+                bc = apiClient.GetChannelBandwidth(cc.SelectedChannelID)
                 cbobandwith.ItemsSource = bc
                 cbobandwith.DisplayMemberPath = "BandwidthName"
                 cbobandwith.SelectedValuePath = "BandwidthID"
@@ -613,7 +612,7 @@ Partial Public Class MainWindow
                 ' f is False only while the bandwidth list is rebound and is set True once the new
                 ' list is in place.
                 f = False
-                bc = a.GetChannelBandwidth(cc.SelectedChannelID)
+                bc = apiClient.GetChannelBandwidth(cc.SelectedChannelID)
                 cbobandwith.ItemsSource = bc
                 cbobandwith.DisplayMemberPath = "BandwidthName"
                 cbobandwith.SelectedValuePath = "BandwidthID"
@@ -708,9 +707,8 @@ Partial Public Class MainWindow
 
     End Sub
     Sub addcbocategory()
-        Dim f As New API
         Dim cg As clsCategoryCollection
-        cg = f.GetFreeVODCategory()
+        cg = apiClient.GetFreeVODCategory()
 
         For Each c As clsCategory In cg
 
@@ -724,12 +722,11 @@ Partial Public Class MainWindow
 
     End Sub
     Sub addtoDatagrid(ByVal t As Boolean, ByVal id As Integer)
-        Dim fc As New API
         If t = False Then
             dgf1.Items.Clear()
             ' fd set here is what addstring looks up, so a VOD list must be loaded before its
             ' details are shown.
-            fd = fc.GetFreeVOD(id)
+            fd = apiClient.GetFreeVOD(id)
             Dim c As clsFreeVOD
             For Each c In fd
 
@@ -742,7 +739,7 @@ Partial Public Class MainWindow
             dgf1.Columns(0).Width = "160"
         Else
             dgf2.Items.Clear()
-            sc = fc.GetSubCategory(id)
+            sc = apiClient.GetSubCategory(id)
             Dim d As clsSubCategory
             For Each d In sc
                 dgf2.Items.Add(d)
@@ -765,7 +762,7 @@ Partial Public Class MainWindow
     End Sub
     Sub addtocboFreeVODbandwith(ByVal id As Integer, ByVal b As Boolean)
         Dim fbc As clsFreeVODBandwithCollection
-        fbc = a.GetFreeVODBandwith(id)
+        fbc = apiClient.GetFreeVODBandwith(id)
         ' fdchek is False only while a bitrate list is being rebound.
         fdchek = False
         If b = False Then
@@ -811,11 +808,11 @@ Partial Public Class MainWindow
     Sub playFreeVOD(ByVal vid As Integer, ByVal ban As Integer)
 
         If IsEvent = False Then
-            Ml.Source = New Uri(a.GetFreeVODPlaylist(vid))
+            Ml.Source = New Uri(apiClient.GetFreeVODPlaylist(vid))
 
             Ml.Play()
         Else
-            Ml.Source = New Uri(a.GetEvenplaylist(vid, ban))
+            Ml.Source = New Uri(apiClient.GetEvenplaylist(vid, ban))
 
             Ml.Play()
         End If
