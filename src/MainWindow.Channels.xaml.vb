@@ -140,7 +140,7 @@ Partial Public Class MainWindow
         Dim myicon As New BitmapImage
         loadsetting()
         f1 = False
-        f2 = False
+        replayStarted = False
         f9 = True
 
         tab = 1
@@ -160,14 +160,14 @@ Partial Public Class MainWindow
         forformload()
         Try
             Try
-                ' While f8 is False, DG_SelectionChanged skips the player and bandwidth setup, so
-                ' filling the list does not start playback.
-                f8 = False
+                ' While channelListFilled is False, DG_SelectionChanged skips the player and
+                ' bandwidth setup, so filling the list does not start playback.
+                channelListFilled = False
                 cc = apiClient.GetChannelList(usrname)
                 For Each c As Channel In cc
                     DG.Items.Add(c)
                 Next
-                f8 = True
+                channelListFilled = True
                 DG.Columns(0).Width = 145
             Catch ex As Exception
             End Try
@@ -240,21 +240,21 @@ Partial Public Class MainWindow
         timer8.Interval = TimeSpan.FromMilliseconds(pro.StartIn())
         timer10.Interval = TimeSpan.FromMilliseconds(pro.AdsInterval())
         addimagetobanner()
-        If f8 = True Then
+        If channelListFilled = True Then
             showml()
             cc.SelectedChannelID = CType(DG.SelectedItem, Channel).ChannelID
-            ' f guards cbobandwith_SelectionChanged. Keeping it False while the ItemsSource is
-            ' swapped stops the intermediate selection from starting a stream.
-            f = False
+            ' bandwidthReady guards cbobandwith_SelectionChanged. Keeping it False while the
+            ' ItemsSource is swapped stops the intermediate selection from starting a stream.
+            bandwidthReady = False
             If cc.SelectedChannel IsNot Nothing Then
                 bc = apiClient.GetChannelBandwidth(cc.SelectedChannelID) 'update cbobandwidth when channel changed
                 cbobandwith.ItemsSource = bc
                 cbobandwith.DisplayMemberPath = "BandwidthName"
                 cbobandwith.SelectedValuePath = "BandwidthID"
             End If
-            ' f is set back to True before Text is assigned below, so that assignment raises
-            ' cbobandwith_SelectionChanged, and that is what starts the stream.
-            f = True
+            ' bandwidthReady is set back to True before Text is assigned below, so that assignment
+            ' raises cbobandwith_SelectionChanged, and that is what starts the stream.
+            bandwidthReady = True
             ' An empty livbanwidth means no quality has been chosen yet, so the channel's default
             ' bandwidth is used.
             If livbanwidth = "" Then
@@ -319,7 +319,7 @@ Partial Public Class MainWindow
         ' list (DGfavo).
         If showlist = False Then
             Try
-                If f = True Then
+                If bandwidthReady = True Then
                     cc.SelectedChannelID = CType(DG.SelectedItem, Channel).ChannelID
                     bc = apiClient.GetChannelBandwidth(cc.SelectedChannelID)
                     ' livbanwidth is brought up to date before the playlist is requested, because
@@ -347,7 +347,7 @@ Partial Public Class MainWindow
             timer2.Start()
         ElseIf showlist = True Then
             Try
-                If f = True Then
+                If bandwidthReady = True Then
                     cc.SelectedChannelID = CType(DGfavo.SelectedItem, Favorite).ChannelID
                     bc = apiClient.GetChannelBandwidth(cc.SelectedChannelID)
                     If livbanwidth <> cbobandwith.SelectedValue Then
@@ -407,16 +407,16 @@ Partial Public Class MainWindow
             timer8.Interval = TimeSpan.FromMilliseconds(pro.StartIn())
             timer10.Interval = TimeSpan.FromMilliseconds(pro.AdsInterval())
             addimagetobanner()
-            ' This is the same f guard as in DG_SelectionChanged: the stream starts only from the
-            ' Text assignment below.
-            f = False
+            ' This is the same bandwidthReady guard as in DG_SelectionChanged: the stream starts
+            ' only from the Text assignment below.
+            bandwidthReady = False
             If cc.SelectedChannel IsNot Nothing Then
                 bc = apiClient.GetChannelBandwidth(CType(DGfavo.SelectedItem, Favorite).ChannelID) 'update cbobandwidth when channel changed
                 cbobandwith.ItemsSource = bc
                 cbobandwith.DisplayMemberPath = "BandwidthName"
                 cbobandwith.SelectedValuePath = "BandwidthID"
             End If
-            f = True
+            bandwidthReady = True
             If livbanwidth = "" Then
                 livbanwidth = bc.FindBanwithbychid(CType(DGfavo.SelectedItem, Favorite).ChannelID).BandwidthID
                 cbobandwith.Text = bc.FindBanwithbychid(CType(DGfavo.SelectedItem, Favorite).ChannelID).BandwidthName
@@ -463,14 +463,14 @@ Partial Public Class MainWindow
         Dim cc As New ChannelCollection
         Dim favoritecc As New BandwidthCollection
         cc = apiClient.GetReplayableChannelList
-        ' f2 is cleared so that rebuilding cbobitrate does not restart a replay through
+        ' replayStarted is cleared so that rebuilding cbobitrate does not restart a replay through
         ' cbobitrate_SelectionChanged. cmdplay_Click sets it again.
-        f2 = False
+        replayStarted = False
         Try
             cc.SelectedChannelID = cbochannel.SelectedValue
             ch = cc.SelectedChannelID
-            ' Clearing the items raises cbobitrate_SelectionChanged. f2 is already False at this
-            ' point.
+            ' Clearing the items raises cbobitrate_SelectionChanged. replayStarted is already False
+            ' at this point.
             cbobitrate.Items.Clear()
             If cc.SelectedChannel IsNot Nothing Then
 
@@ -511,8 +511,8 @@ Partial Public Class MainWindow
                 replaycc = apiClient.GetReplayableChannelList()
                 Try
                     indxtab2 = cbotime.Items.IndexOf(cbotime.SelectedItem)
-                    f5 = True
-                    f6 = True
+                    replayPlayed = True
+                    pauseAllowed = True
                     Dim ch As String
                     ' A replay starts only when channel, bitrate, time and date are all set.
                     ' Otherwise the seekbar is reset and disabled.
@@ -522,7 +522,7 @@ Partial Public Class MainWindow
                         lbChannelShow.Visibility = Windows.Visibility.Visible
                         tab = 2
                         cmdp.Focus()
-                        f2 = True
+                        replayStarted = True
                         Dim dat1 As Date = dp.SelectedDate
                         ch = cbochannel.SelectedValue
                         sendchannelid = ch
@@ -587,8 +587,9 @@ Partial Public Class MainWindow
         Try
             replayshow()
             ' A bitrate change replays immediately only after cmdplay_Click has started a replay
-            ' (f2 True). The channel comes from ch, which cbochannel_SelectionChanged stored.
-            If f2 = True Then
+            ' (replayStarted True). The channel comes from ch, which cbochannel_SelectionChanged
+            ' stored.
+            If replayStarted = True Then
                 Dim dat As Date = dp.SelectedDate
                 Dim d As Date = Convert.ToDateTime(cbotime.Text)
                 favoritecc = apiClient.GetReplayBandwidth(ch)
@@ -602,8 +603,8 @@ Partial Public Class MainWindow
         Catch ex As Exception
             Exit Sub
         End Try
-        ' livetvshow runs only while f5 is False. cmdplay_Click sets f5 to True.
-        If f5 = False Then
+        ' livetvshow runs only while replayPlayed is False. cmdplay_Click sets replayPlayed to True.
+        If replayPlayed = False Then
             livetvshow()
         End If
 

@@ -28,12 +28,12 @@ Partial Public Class MainWindow
 
     Dim time As Integer
     ' Global var
-    Dim f2 As Boolean
+    Dim replayStarted As Boolean
 
     Dim f4 As Boolean
-    Dim f5 As Boolean
+    Dim replayPlayed As Boolean
     Dim f7 As Boolean
-    Dim f8 As Boolean
+    Dim channelListFilled As Boolean
     Dim f9 As Boolean
     Dim topshow As Boolean
     Dim selectdate As Date
@@ -166,12 +166,13 @@ Partial Public Class MainWindow
 
     ' shortcut key
     Private Sub Pause(ByVal sender As System.Object, ByVal e As System.Windows.Input.ExecutedRoutedEventArgs)
-        ' The shortcut does nothing while f6 is False; focus moves to cmdp only after a toggle.
-        If f6 = False Then
+        ' The shortcut does nothing while pauseAllowed is False; focus moves to cmdp only after a
+        ' toggle.
+        If pauseAllowed = False Then
             Exit Sub
         Else
             PlayButton()
-            f6 = True
+            pauseAllowed = True
         End If
         cmdp.Focus()
     End Sub
@@ -255,8 +256,8 @@ Partial Public Class MainWindow
 
             Try
                 Favo = apiClient.GetFavorite(usrname)
-                ' The loop variables f and c are new locals that hide the Boolean field f and the
-                ' Integer field c; those fields are not changed here.
+                ' The loop variable c is a new local that hides the Integer field c; that field is not
+                ' changed here.
                 For Each f As Favorite In Favo
                     DGfavo.Items.Add(f)
                 Next

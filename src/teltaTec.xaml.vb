@@ -55,14 +55,14 @@ Partial Public Class MainWindow
     Dim fdchek As Boolean
     Dim uri As String
     Dim ml12 As MediaElement
-    Dim f As Boolean
+    Dim bandwidthReady As Boolean
     Dim f1 As Boolean
     Dim tab As Integer
     Dim indxtab1 As Integer
     Dim indxtab3 As Integer
     Dim indxtab2 As Integer
     Dim indxtab4 As Integer
-    Dim f6 As Boolean
+    Dim pauseAllowed As Boolean
     Dim internet As Boolean
     Dim checkmini As Boolean
     Dim labelshow As Boolean
@@ -340,7 +340,7 @@ Partial Public Class MainWindow
             ch = apiClient.GetChannelList(usrname)
 
             Dim bc As New BandwidthCollection
-            f6 = False
+            pauseAllowed = False
 
             ' play True means playback is paused. This branch pauses and sets it, the other
             ' resumes and clears it, and the icon shows the action the next press will take.
@@ -553,14 +553,14 @@ Partial Public Class MainWindow
             sendchannelid = "bayontv"
             chid = cc.SelectedChannelID
             If cc.SelectedChannel IsNot Nothing Then
-                f = False
+                bandwidthReady = False
                 bc = apiClient.GetChannelBandwidth(cc.SelectedChannelID)
                 cbobandwith.ItemsSource = bc
                 cbobandwith.DisplayMemberPath = "BandwidthName"
                 cbobandwith.SelectedValuePath = "BandwidthID"
             End If
 
-            f = True
+            bandwidthReady = True
 
             ' The combo shows the channel's default bandwidth by name, while livbanwidth keeps its
             ' ID.
@@ -609,15 +609,15 @@ Partial Public Class MainWindow
 
             chid = cc.SelectedChannelID
             If cc.SelectedChannel IsNot Nothing Then
-                ' f is False only while the bandwidth list is rebound and is set True once the new
-                ' list is in place.
-                f = False
+                ' bandwidthReady is False only while the bandwidth list is rebound and is set True
+                ' once the new list is in place.
+                bandwidthReady = False
                 bc = apiClient.GetChannelBandwidth(cc.SelectedChannelID)
                 cbobandwith.ItemsSource = bc
                 cbobandwith.DisplayMemberPath = "BandwidthName"
                 cbobandwith.SelectedValuePath = "BandwidthID"
             End If
-            f = True
+            bandwidthReady = True
             If cc.SelectedChannel Is Nothing Then Exit Sub
 
             cbobandwith.Text = bc.FindBandwidthByID(cc.SelectedChannel.DefaultBandwidthID).BandwidthName
