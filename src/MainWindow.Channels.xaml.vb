@@ -134,9 +134,7 @@ Partial Public Class MainWindow
 
     Private Sub MainWindow_Loaded(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs) Handles Me.Loaded
         datapicker()
-        Dim bc As New BandwidthCollection
         Dim replaycc As New ChannelCollection
-        Dim favoritecc As New BandwidthCollection
         Dim myicon As New BitmapImage
         loadsetting()
         f1 = False
@@ -461,7 +459,7 @@ Partial Public Class MainWindow
 #Region "Replay TV"
     Private Sub cbochannel_SelectionChanged(ByVal sender As Object, ByVal e As System.Windows.Controls.SelectionChangedEventArgs) Handles cbochannel.SelectionChanged
         Dim cc As New ChannelCollection
-        Dim favoritecc As New BandwidthCollection
+        Dim replaybc As New BandwidthCollection
         cc = apiClient.GetReplayableChannelList
         ' replayStarted is cleared so that rebuilding cbobitrate does not restart a replay through
         ' cbobitrate_SelectionChanged. cmdplay_Click sets it again.
@@ -474,8 +472,8 @@ Partial Public Class MainWindow
             cbobitrate.Items.Clear()
             If cc.SelectedChannel IsNot Nothing Then
 
-                favoritecc = apiClient.GetReplayBandwidth(cc.SelectedChannelID)
-                For Each B As Bandwidth In favoritecc
+                replaybc = apiClient.GetReplayBandwidth(cc.SelectedChannelID)
+                For Each B As Bandwidth In replaybc
 
                     cbobitrate.Items.Add(B.BandwidthName)
                 Next
@@ -582,7 +580,7 @@ Partial Public Class MainWindow
 
 
         Dim cc As New ChannelCollection
-        Dim favoritecc As New BandwidthCollection
+        Dim replaybc As New BandwidthCollection
         cc = apiClient.GetReplayableChannelList
         Try
             replayshow()
@@ -592,8 +590,8 @@ Partial Public Class MainWindow
             If replayStarted = True Then
                 Dim dat As Date = dp.SelectedDate
                 Dim d As Date = Convert.ToDateTime(cbotime.Text)
-                favoritecc = apiClient.GetReplayBandwidth(ch)
-                Ml.Source = New Uri(apiClient.GetReplayPlaylist(ch, favoritecc.FindBandwidthID(cbobitrate.SelectedItem), dat, d))
+                replaybc = apiClient.GetReplayBandwidth(ch)
+                Ml.Source = New Uri(apiClient.GetReplayPlaylist(ch, replaybc.FindBandwidthID(cbobitrate.SelectedItem), dat, d))
                 ml.LoadedBehavior = MediaState.Manual
                 ml.UnloadedBehavior = MediaState.Manual
                 Ml.Play()

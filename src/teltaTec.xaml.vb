@@ -339,7 +339,6 @@ Partial Public Class MainWindow
             Dim Image As Windows.Media.Imaging.BitmapImage = New Windows.Media.Imaging.BitmapImage
             ch = apiClient.GetChannelList(usrname)
 
-            Dim bc As New BandwidthCollection
             pauseAllowed = False
 
             ' play True means playback is paused. This branch pauses and sets it, the other
@@ -410,7 +409,6 @@ Partial Public Class MainWindow
     Function checkReplay() As Boolean
 
         Dim rbc As New BandwidthCollection
-        Dim bid As Integer = -1
         Dim c As Integer
 
         Try
