@@ -83,7 +83,7 @@ Partial Public Class LoginForm
     Private Sub cmdregister_Click(sender As Object, e As RoutedEventArgs) Handles cmdregister.Click
 
         If InternetConnectionCheck.IsInternetConnected() = False Then
-            MsgBox("Your Connection is down!" & vbNewLine & "Please, check your connection and try again!", 16, "TeltaTec")
+            MsgBox("Your Connection is down!" & vbNewLine & "Please, check your connection and try again!", MsgBoxStyle.Critical, "TeltaTec")
         Else
             Dim url As String = "http://tvservice.example/register/desktop"
             System.Diagnostics.Process.Start(url)
@@ -205,7 +205,7 @@ Partial Public Class LoginForm
         showloading()
         If InternetConnectionCheck.IsInternetConnected() = False Then
             showform()
-            MsgBox("Your Connection is down!" & vbNewLine & "Please, check your connection and try again!", 16, "TeltaTec")
+            MsgBox("Your Connection is down!" & vbNewLine & "Please, check your connection and try again!", MsgBoxStyle.Critical, "TeltaTec")
             Exit Sub
         End If
         usrname = txtusn.Text
@@ -213,12 +213,12 @@ Partial Public Class LoginForm
 
         If txtusn.Text = "" Then
             showform()
-            MsgBox("Please, fill your Username!", 16, "TeltaTec")
+            MsgBox("Please, fill your Username!", MsgBoxStyle.Critical, "TeltaTec")
             txtusn.Focus()
             Exit Sub
         ElseIf txtusp.Password = "" Then
             showform()
-            MsgBox("Please, fill your password", 16, "TeltaTec")
+            MsgBox("Please, fill your password", MsgBoxStyle.Critical, "TeltaTec")
             txtusp.Focus()
             Exit Sub
         End If
@@ -269,7 +269,7 @@ Partial Public Class LoginForm
             txtusn.Clear()
             txtusp.Clear()
             txtusn.Focus()
-            MsgBox("Invalid UserName or Password !", 16, "TeltaTec")
+            MsgBox("Invalid UserName or Password !", MsgBoxStyle.Critical, "TeltaTec")
 
         End If
 
@@ -278,7 +278,7 @@ Partial Public Class LoginForm
 
     Private Sub cmdforget_Click(sender As Object, e As RoutedEventArgs) Handles cmdforget.Click
         If InternetConnectionCheck.IsInternetConnected() = False Then
-            MsgBox("Your Connection is down!" & vbNewLine & "Please, check your connection and try again!", 16, "TeltaTec")
+            MsgBox("Your Connection is down!" & vbNewLine & "Please, check your connection and try again!", MsgBoxStyle.Critical, "TeltaTec")
             Exit Sub
         End If
         Dim url As String = "http://tvservice.example/forgot-password"
@@ -612,7 +612,7 @@ Partial Public Class LoginForm
         showdownload()
         If InternetConnectionCheck.IsInternetConnected() = False Then
             showform()
-            MsgBox("Your Connection is down!" & vbNewLine & "Please, check your connection and try again!", 16, "TeltaTec")
+            MsgBox("Your Connection is down!" & vbNewLine & "Please, check your connection and try again!", MsgBoxStyle.Critical, "TeltaTec")
             Exit Sub
         End If
         BackgroundWorker1.RunWorkerAsync()
@@ -621,7 +621,7 @@ Partial Public Class LoginForm
     End Sub
     Private Sub cmdYes1_Click(sender As Object, e As RoutedEventArgs) Handles cmdYes1.Click
         If InternetConnectionCheck.IsInternetConnected() = False Then
-            MsgBox("Your Connection is down!" & vbNewLine & "Please, check your connection and try again!", 16, "TeltaTec")
+            MsgBox("Your Connection is down!" & vbNewLine & "Please, check your connection and try again!", MsgBoxStyle.Critical, "TeltaTec")
             Exit Sub
         End If
         Dim url As String = up.Downloadpage
@@ -631,7 +631,7 @@ Partial Public Class LoginForm
 
     Private Sub cmdOk_Click(sender As Object, e As RoutedEventArgs) Handles cmdOk.Click
         If InternetConnectionCheck.IsInternetConnected() = False Then
-            MsgBox("Your Connection is down!" & vbNewLine & "Please, check your connection and try again!", 16, "TeltaTec")
+            MsgBox("Your Connection is down!" & vbNewLine & "Please, check your connection and try again!", MsgBoxStyle.Critical, "TeltaTec")
             Exit Sub
         End If
         Dim url As String = up.Downloadpage

@@ -187,7 +187,7 @@ Partial Public Class MainWindow
             End Try
 
 
-            DGfavo.Columns(0).Width = "145"
+            DGfavo.Columns(0).Width = 145
             myicon.BeginInit()
             myicon.UriSource = New Uri("/teltatec;component/Images/paus.png", UriKind.Relative)
             myicon.EndInit()

@@ -208,13 +208,13 @@ Partial Public Class MainWindow
 
     Public Sub livetvshow()
 
-        lbChannelShow.FontSize = "20"
+        lbChannelShow.FontSize = 20
 
     End Sub
     Public Sub replayshow()
 
 
-        lbChannelShow.FontSize = "15"
+        lbChannelShow.FontSize = 15
 
     End Sub
 
@@ -301,8 +301,8 @@ Partial Public Class MainWindow
 
                 ' Restores the fixed 704 by 400 player size and the margins used outside
                 ' fullscreen.
-                dpContainer.Height = "400"
-                dpContainer.Width = "704"
+                dpContainer.Height = 400
+                dpContainer.Width = 704
                 Ml.Margin = New Thickness(2, 2, 0, 0)
 
                 Ml.Play()
@@ -734,7 +734,7 @@ Partial Public Class MainWindow
             dgf1.SelectedValuePath = "VODID"
 
             ' Assumes the grid has at least one column.
-            dgf1.Columns(0).Width = "160"
+            dgf1.Columns(0).Width = 160
         Else
             dgf2.Items.Clear()
             sc = apiClient.GetSubCategory(id)
@@ -931,7 +931,7 @@ Partial Public Class MainWindow
     ''' </summary>
     Private Sub social_Click(ByVal sender As Object, ByVal e As RoutedEventArgs) Handles cmdfacebook.Click, cmdtwitter.Click, cmdlike.Click
         If InternetConnectionCheck.IsInternetConnected() = False Then
-            MsgBox("Your Connection is down!" & vbNewLine & "Please, check your connection and try again!", 16, "TeltaTec")
+            MsgBox("Your Connection is down!" & vbNewLine & "Please, check your connection and try again!", MsgBoxStyle.Critical, "TeltaTec")
         Else
             System.Diagnostics.Process.Start("http://tvservice.example/" & CType(sender, FrameworkElement).Name.Substring(3))
         End If
