@@ -512,7 +512,7 @@ Partial Public Class LoginForm
             InputManager.Current.ProcessInput(newEvent)
         End If
     End Sub
-    Private Sub txtusp_KeyUp(sender As Object, e As KeyEventArgs) Handles txtusp.KeyDown
+    Private Sub txtusp_KeyDown(sender As Object, e As KeyEventArgs) Handles txtusp.KeyDown
         If e.Key = Key.Enter Then
 
             cmdlogin_Click(sender, e)
@@ -595,7 +595,7 @@ Partial Public Class LoginForm
         changeIcon(imgClose1, "/teltatec;component/Images/button/buttonCloseover.png")
     End Sub
 
-    Private Sub imgClose_MouseLeave(sender As Object, e As MouseEventArgs) Handles imgClose1.MouseLeave
+    Private Sub imgClose1_MouseLeave(sender As Object, e As MouseEventArgs) Handles imgClose1.MouseLeave
         changeIcon(imgClose1, "/teltatec;component/Images/button/buttonClose.png")
     End Sub
 
