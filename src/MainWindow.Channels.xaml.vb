@@ -224,7 +224,7 @@ Partial Public Class MainWindow
         cmdplaybt.IsEnabled = False
         seekbar.IsEnabled = False
         seekbar.Value = 0 'reset seekbar
-        f7 = False
+        seekEnabled = False
         dgf1.SelectedIndex = -1
         indxtab1 = DG.Items.IndexOf(DG.SelectedItem)
 
@@ -391,7 +391,7 @@ Partial Public Class MainWindow
         cmdplaybt.IsEnabled = False
         seekbar.IsEnabled = False
         seekbar.Value = 0 'reset seekbar
-        f7 = False
+        seekEnabled = False
         tab = 3
         indxtab3 = DGfavo.Items.IndexOf(DGfavo.SelectedItem)
         livetvshow()
@@ -551,7 +551,7 @@ Partial Public Class MainWindow
                     dgf1.SelectedIndex = -1
                     s = True
 
-                    f7 = True
+                    seekEnabled = True
                     cmdplaybt.IsEnabled = True
 
                     ' The date is shown as a two-digit day, an abbreviated month name and a

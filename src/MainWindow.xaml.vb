@@ -32,7 +32,7 @@ Partial Public Class MainWindow
 
     Dim f4 As Boolean
     Dim replayPlayed As Boolean
-    Dim f7 As Boolean
+    Dim seekEnabled As Boolean
     Dim channelListFilled As Boolean
     Dim f9 As Boolean
     Dim topshow As Boolean
